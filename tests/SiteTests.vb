@@ -41,7 +41,13 @@ Public Class SiteTests
 
     <Fact>
     Public Sub SiteRefusesAndDetailsAreKept()
-        Dim result = UseDialog(Sub(dialog) Fill(dialog, "09121234567", "علی", "رضایی"))
+        Dim button As Button = Nothing
+        Dim result = UseDialog(Sub(dialog)
+                                   Fill(dialog, "09121234567", "علی", "رضایی")
+                                   button = Field(Of Button)(dialog, "Button2")
+                               End Sub)
+        Assert.True(button.Enabled)
+        Assert.Equal("فعال سازی مستقیم", button.Text)
         Assert.Equal(DialogResult.None, result)
         Assert.Equal({"برای این شماره سریال و بارکد فعال سازی ثبت نشده است"}, Messages)
         Dim request As String = LinesFromSite(2)(1)
