@@ -16,20 +16,18 @@ Namespace olampus_ns
             Dim fp As String = pathh("\data\" & file)
             Dim lines As New List(Of String)
             If IO.File.Exists(fp) Then lines.AddRange(IO.File.ReadAllLines(fp, System.Text.Encoding.UTF8))
-            Dim sectionLine As Integer = lines.IndexOf("[" & section & "]")
-            If sectionLine < 0 Then
+            Dim i As Integer = lines.IndexOf("[" & section & "]") + 1
+            If i = 0 Then
                 lines.Add("[" & section & "]")
-                lines.Add(key & "=" & value)
+                i = lines.Count
+            End If
+            Do While i < lines.Count AndAlso Not lines(i).StartsWith("[") AndAlso Not lines(i).StartsWith(key & "=")
+                i += 1
+            Loop
+            If i < lines.Count AndAlso lines(i).StartsWith(key & "=") Then
+                lines(i) = key & "=" & value
             Else
-                Dim i As Integer = sectionLine + 1
-                Do While i < lines.Count AndAlso Not lines(i).StartsWith("[")
-                    If lines(i).StartsWith(key & "=") Then
-                        lines(i) = key & "=" & value
-                        Exit Do
-                    End If
-                    i += 1
-                Loop
-                If i = lines.Count OrElse lines(i).StartsWith("[") Then lines.Insert(i, key & "=" & value)
+                lines.Insert(i, key & "=" & value)
             End If
             IO.File.WriteAllLines(fp, lines, System.Text.Encoding.UTF8)
         End Sub
