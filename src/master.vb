@@ -59,6 +59,7 @@ Namespace olampus_ns
             FileOpen(ft, pathh("\" & file), OpenMode.Random, , , 200)
             FileGet(ft, value, n)
             FileClose(ft)
+            If value Is Nothing Then value = ""
             Return value
         End Function
 

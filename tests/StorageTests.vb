@@ -35,6 +35,8 @@ Public Class StorageTests
         Assert.NotEqual(firstId, kept)
         Assert.Equal(firstId, store.rgb(kept))
         UseDialog(Sub(dialog) Assert.Equal(firstId, Field(Of TextBox)(dialog, "shenasai_TextBox3").Text))
+        store.sett_writer2_all(200, store.rgb(""), "data\base\main")
+        UseDialog(Sub(dialog) Assert.InRange(CInt(Field(Of TextBox)(dialog, "shenasai_TextBox3").Text), 2001, 99999))
     End Sub
 
     <Fact>
