@@ -7,7 +7,7 @@ Module public_objects
     Public soft_title As String = major.pro_name("")
     Public au As New font_reader
     Public yg As New font_reader
-    Public gergetrtrg As String = "کاربر گرامی: ابتدا با اجرای برنامه اصلی نسبت به فعالسازی برنامه اقدام کرده سپس کد جدید را فعال نمایید"
+    Public activate_main_first_message As String = "کاربر گرامی: ابتدا با اجرای برنامه اصلی نسبت به فعالسازی برنامه اقدام کرده سپس کد جدید را فعال نمایید"
 End Module
 
 Class tl

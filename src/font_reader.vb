@@ -755,7 +755,7 @@ netetr:
                 End If
             End If
 
-            MsgBox(public_objects.gergetrtrg, MsgBoxStyle.Information, "")
+            MsgBox(public_objects.activate_main_first_message, MsgBoxStyle.Information, "")
             Call Tiny.DisconnectFromTinyHID
             Return False
 pppp:
