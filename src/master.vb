@@ -1,6 +1,6 @@
 Namespace olampus_ns
     ''' <summary>
-    ''' Storage, encodings, licence codes and messages that every job uses.
+    ''' Storage, encodings, licence codes and messages that the lock checks and the activation dialog use.
     ''' It must not reach public_objects: that module creates it first.
     ''' </summary>
     Public Class master
